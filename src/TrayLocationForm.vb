@@ -20,6 +20,7 @@ Partial Public NotInheritable Class TrayLocationForm
 
     Public Sub New()
         MyBase.New()
+        InitializeComponent()
 
         ' The argument matches the check compared at the top of UpdateStartupShortcut, so
         ' launching checks the existing shortcut instead of toggling it.
