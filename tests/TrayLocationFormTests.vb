@@ -101,6 +101,7 @@ Public Class TrayLocationFormTests
                     box = CType(Form.Invoke(New Func(Of Form)(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = j.bz(619611306)))), Form)
                     Return box IsNot Nothing
                 End Function)
+        ' Mono's message box keeps its text in this field.
         Dim message As String = FieldOf(Of String)(box, "msgbox_text")
         Form.Invoke(New MethodInvoker(AddressOf box.Close))
         Assert.Contains(Application.ProductVersion, message)
