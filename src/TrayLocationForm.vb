@@ -28,8 +28,8 @@ Partial Public NotInheritable Class TrayLocationForm
         updateThread = Nothing
         updateThread = New Thread(AddressOf RunLocationLoop)
         ' This thread is a foreground thread, so it keeps the process alive until CloseApplication
-        ' aborts it. It writes to NotifyIcon, which Start_Load creates, so it must not touch the
-        ' icon before the form has loaded.
+        ' aborts it. It writes to NotifyIcon, which Start_Load creates, so it waits for the icon
+        ' before touching it.
         updateThread.Start()
 
     End Sub
@@ -159,8 +159,9 @@ Partial Public NotInheritable Class TrayLocationForm
 
                 Thread.Sleep(500)
 
-                ' The loop polls every 500 ms until the tracker reports a settled position.
-                If isEstablished.HasStablePosition Then
+                ' The loop polls every 500 ms until the tracker reports a settled position and the
+                ' form has loaded its icon.
+                If isEstablished.HasStablePosition AndAlso NotifyIcon IsNot Nothing Then
                     If oldLat <> isEstablished.LastPosition.Position.Location.Latitude OrElse oldLong <> isEstablished.LastPosition.Position.Location.Longitude Then
                         NotifyIcon.Text = j.bz(619611281) + isEstablished.LastPosition.Position.Location.Latitude.ToString(j.bz(619612018)) + j.bz(619611969) + isEstablished.LastPosition.Position.Location.Longitude.ToString(j.bz(619612018))
 
@@ -184,9 +185,9 @@ Partial Public NotInheritable Class TrayLocationForm
     ''' </summary>
     Friend Sub UpdateStartupShortcut(ByVal Value As String)
         Try
-            ' The target is built from the current working directory, not the executable's own
-            ' location, so it depends on where the program was started from.
-            Dim AppExeDir As String = Environment.CurrentDirectory + j.bz(619611949)
+            ' The target is built from the executable's own folder, so it does not depend on where
+            ' the program was started from.
+            Dim AppExeDir As String = System.Windows.Forms.Application.StartupPath + j.bz(619611949)
             Dim AutoRunLink As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
             Dim AppExe As String = j.bz(619611962)
             Dim AutoRun As String = AutoRunLink + j.bz(619611906) + AppExe
@@ -226,7 +227,7 @@ Partial Public NotInheritable Class TrayLocationForm
                     shortcut = CallByName(WshShellAutoRun, j.bz(619612042), CallType.Get, AutoRunLink + j.bz(619612055))
                     CallByName(shortcut, j.bz(619611768), CallType.Let, AppExeDir)
                     ' The working directory is set to the same folder the target was built from.
-                    CallByName(shortcut, j.bz(619611721), CallType.Let, Environment.CurrentDirectory)
+                    CallByName(shortcut, j.bz(619611721), CallType.Let, System.Windows.Forms.Application.StartupPath)
                     CallByName(shortcut, j.bz(619611728), CallType.Let, 4)
                     CallByName(shortcut, j.bz(619611682), CallType.Let, CallByName(WshShellAutoRun, j.bz(619611661), CallType.Get, AppExeDir + j.bz(619611884)))
                     CallByName(shortcut, j.bz(619611874), CallType.Method)

@@ -2,6 +2,8 @@
 ' user's: LOCATION_READINGS names a text file with one "latitude longitude" reading a line.
 Namespace System.Device.Location
     Public Class GeoCoordinateWatcher
+        Implements IDisposable
+
         Private Const ReadingInterval As Integer = 400
         Private Running As Boolean
 
@@ -34,6 +36,10 @@ Namespace System.Device.Location
 
         Public Sub [Stop]()
             Running = False
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            [Stop]()
         End Sub
 
         Private Sub Feed(ByVal readings As List(Of GeoCoordinate))
