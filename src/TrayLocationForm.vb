@@ -59,7 +59,7 @@ Partial Public NotInheritable Class TrayLocationForm
         StartupItem.Text = j.bz(619611445)
         StartupItem.Enabled = True
         ' The check mark comes from the saved setting, not from whether the shortcut exists.
-        StartupItem.Checked = AppSettings.GetSettings().StartWithWindows
+        StartupItem.Checked = My.Settings.StartWithWindows
 
         'WebsiteItem
         WebsiteItem = New MenuItem
@@ -120,10 +120,10 @@ Partial Public NotInheritable Class TrayLocationForm
     Private Sub StartupItem_Click()
         ' The setting is saved before the shortcut changes, so the next launch's check at startup
         ' sees the new value.
-        AppSettings.GetSettings().StartWithWindows = Not AppSettings.GetSettings().StartWithWindows
-        AppSettings.GetSettings().Save()
-        StartupItem.Checked = AppSettings.GetSettings().StartWithWindows
-        If AppSettings.GetSettings().StartWithWindows Then
+        My.Settings.StartWithWindows = Not My.Settings.StartWithWindows
+        My.Settings.Save()
+        StartupItem.Checked = My.Settings.StartWithWindows
+        If My.Settings.StartWithWindows Then
             UpdateStartupShortcut(j.bz(619611574))
         Else
             UpdateStartupShortcut(j.bz(619611528))
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class TrayLocationForm
             ' already points at this executable. Otherwise it switches to create mode. If the
             ' setting is off, the shortcut is deleted below and not recreated.
             If Value = j.bz(619611519) Then
-                If AppSettings.GetSettings().StartWithWindows = True Then
+                If My.Settings.StartWithWindows = True Then
                     If System.IO.File.Exists(AutoRun) Then
                         Dim wshShell = New Object
                         wshShell = CreateObject(j.bz(619611930))

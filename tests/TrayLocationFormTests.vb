@@ -11,8 +11,8 @@ Public Class TrayLocationFormTests
     Private Form As TrayLocationForm
 
     Private Sub Start(ByVal startWithWindows As Boolean, ByVal ParamArray readingLines() As String)
-        AppSettings.GetSettings().StartWithWindows = startWithWindows
-        AppSettings.GetSettings().Save()
+        My.Settings.StartWithWindows = startWithWindows
+        My.Settings.Save()
         IO.File.WriteAllLines(Readings, readingLines)
         Environment.SetEnvironmentVariable("LOCATION_READINGS", If(readingLines.Length = 0, Nothing, Readings))
         Dim app As New My.MyApplication()

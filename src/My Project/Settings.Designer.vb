@@ -21,4 +21,17 @@ Namespace My
             End Set
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleName(),
+     Global.System.Diagnostics.DebuggerNonUserCode()>
+    Friend Module MySettingsProperty
+        ''' <summary>
+        ''' Changes stay in memory until Save is called, as StartupItem_Click does.
+        ''' </summary>
+        Friend ReadOnly Property Settings() As Global.My.MySettings
+            Get
+                Return Global.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
