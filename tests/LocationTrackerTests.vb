@@ -2,7 +2,7 @@ Public Class LocationTrackerTests
     <Fact>
     Public Sub StableOnlyAfterMoreThanFiveIdenticalReadingsAndAChangeStartsAgain()
         Dim tracker As New LocationTracker()
-        Dim handler As MethodInfo = GetType(LocationTracker).GetMethod("pos_PositionChanged", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim handler As MethodInfo = GetType(LocationTracker).GetMethod("Watcher_PositionChanged", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim report = Sub(latitude As Double, times As Integer)
                          For i As Integer = 1 To times
                              handler.Invoke(tracker, New Object() {Nothing, New GeoPositionChangedEventArgs(Of GeoCoordinate)(New GeoPosition(Of GeoCoordinate)(New GeoCoordinate(latitude, 7)))})
