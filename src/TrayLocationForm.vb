@@ -28,12 +28,12 @@ Partial Public NotInheritable Class TrayLocationForm
         updateThread = Nothing
         updateThread = New Thread(AddressOf RunLocationLoop)
         ' This thread is a foreground thread, so it keeps the process alive until CloseApplication
-        ' aborts it. It writes to NotifyIcon, which Start_Load creates, so it waits for the icon
-        ' before touching it.
+        ' aborts it. It writes to NotifyIcon, which TrayLocationForm_Load creates, so it waits for
+        ' the icon before touching it.
         updateThread.Start()
 
     End Sub
-    Private Sub Start_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub TrayLocationForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Zero opacity and size keep the form invisible, leaving the tray icon as the only
         ' interface.
         Me.Opacity = 0
@@ -150,32 +150,32 @@ Partial Public NotInheritable Class TrayLocationForm
         Static oldLat As Double = 0
 
         Static oldLong As Double = 0
-        Dim isEstablished As New LocationTracker()
-        isEstablished.StartWatching()
+        Dim tracker As New LocationTracker()
+        tracker.StartWatching()
         ' If the watcher does not start within one second, the loop never runs and the tooltip
         ' keeps its initial text.
-        If isEstablished.HasWatcherStarted Then
+        If tracker.HasWatcherStarted Then
             Do While 1 = 1
 
                 Thread.Sleep(500)
 
                 ' The loop polls every 500 ms until the tracker reports a settled position and the
                 ' form has loaded its icon.
-                If isEstablished.HasStablePosition AndAlso NotifyIcon IsNot Nothing Then
-                    If oldLat <> isEstablished.LastPosition.Position.Location.Latitude OrElse oldLong <> isEstablished.LastPosition.Position.Location.Longitude Then
-                        NotifyIcon.Text = j.bz(619611281) + isEstablished.LastPosition.Position.Location.Latitude.ToString(j.bz(619612018)) + j.bz(619611969) + isEstablished.LastPosition.Position.Location.Longitude.ToString(j.bz(619612018))
+                If tracker.HasStablePosition AndAlso NotifyIcon IsNot Nothing Then
+                    If oldLat <> tracker.LastPosition.Position.Location.Latitude OrElse oldLong <> tracker.LastPosition.Position.Location.Longitude Then
+                        NotifyIcon.Text = j.bz(619611281) + tracker.LastPosition.Position.Location.Latitude.ToString(j.bz(619612018)) + j.bz(619611969) + tracker.LastPosition.Position.Location.Longitude.ToString(j.bz(619612018))
 
                     End If
 
                     NotifyIcon.Icon = a.aq()
 
-                    isEstablished.StopWatching()
+                    tracker.StopWatching()
                     ' 900000 ms is 15 minutes. The watcher is stopped during the wait and
                     ' restarted afterwards.
                     Thread.Sleep(900000)
                     ' StartWatching clears HasStablePosition, so the next pass waits for a fresh
                     ' settled position.
-                    isEstablished.StartWatching()
+                    tracker.StartWatching()
                 End If
             Loop
         End If
@@ -183,18 +183,18 @@ Partial Public NotInheritable Class TrayLocationForm
     ''' <summary>
     ''' Any error is caught and ignored, leaving the startup folder as it was with no message.
     ''' </summary>
-    Friend Sub UpdateStartupShortcut(ByVal Value As String)
+    Friend Sub UpdateStartupShortcut(ByVal mode As String)
         Try
             ' The target is built from the executable's own folder, so it does not depend on where
             ' the program was started from.
             Dim AppExeDir As String = System.Windows.Forms.Application.StartupPath + j.bz(619611949)
-            Dim AutoRunLink As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
+            Dim StartupFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
             Dim AppExe As String = j.bz(619611962)
-            Dim AutoRun As String = AutoRunLink + j.bz(619611906) + AppExe
+            Dim AutoRun As String = StartupFolder + j.bz(619611906) + AppExe
             ' Check mode returns early only when the setting is on and the existing shortcut
             ' already points at this executable. Otherwise it switches to create mode. If the
             ' setting is off, the shortcut is deleted below and not recreated.
-            If Value = j.bz(619611519) Then
+            If mode = j.bz(619611519) Then
                 If My.Settings.StartWithWindows = True Then
                     If System.IO.File.Exists(AutoRun) Then
                         Dim wshShell = New Object
@@ -207,10 +207,10 @@ Partial Public NotInheritable Class TrayLocationForm
                         If CallByName(CallByName(propToChange, j.bz(619612098), CallType.Get), j.bz(619612112), CallType.Get).ToString = AppExeDir + j.bz(619612075) Then
                             Exit Sub
                         Else
-                            Value = j.bz(619611574)
+                            mode = j.bz(619611574)
                         End If
                     Else
-                        Value = j.bz(619611574)
+                        mode = j.bz(619611574)
                     End If
 
                 End If
@@ -219,12 +219,12 @@ Partial Public NotInheritable Class TrayLocationForm
             If System.IO.File.Exists(AutoRun) Then
                 System.IO.File.Delete(AutoRun)
             End If
-            If Value = j.bz(619611574) Then
+            If mode = j.bz(619611574) Then
                 Try
                     Dim shortcut As Object
                     Dim WshShellAutoRun As Object = CreateObject(j.bz(619612094))
 
-                    shortcut = CallByName(WshShellAutoRun, j.bz(619612042), CallType.Get, AutoRunLink + j.bz(619612055))
+                    shortcut = CallByName(WshShellAutoRun, j.bz(619612042), CallType.Get, StartupFolder + j.bz(619612055))
                     CallByName(shortcut, j.bz(619611768), CallType.Let, AppExeDir)
                     ' The working directory is set to the same folder the target was built from.
                     CallByName(shortcut, j.bz(619611721), CallType.Let, System.Windows.Forms.Application.StartupPath)
