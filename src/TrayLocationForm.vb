@@ -25,8 +25,6 @@ Partial Public NotInheritable Class TrayLocationForm
         ' The argument matches the check compared at the top of UpdateStartupShortcut, so
         ' launching checks the existing shortcut instead of toggling it.
         UpdateStartupShortcut(j.bz(619611519))
-        updateThread = Nothing
-        updateThread = New Thread(AddressOf RunLocationLoop)
         ' This thread is a foreground thread, so it keeps the process alive until CloseApplication
         ' aborts it. It writes to NotifyIcon, which TrayLocationForm_Load creates, so it waits for
         ' the icon before touching it.
@@ -155,7 +153,7 @@ Partial Public NotInheritable Class TrayLocationForm
         ' If the watcher does not start within one second, the loop never runs and the tooltip
         ' keeps its initial text.
         If tracker.HasWatcherStarted Then
-            Do While 1 = 1
+            Do
 
                 Thread.Sleep(500)
 
@@ -197,13 +195,10 @@ Partial Public NotInheritable Class TrayLocationForm
             If mode = j.bz(619611519) Then
                 If My.Settings.StartWithWindows = True Then
                     If System.IO.File.Exists(AutoRun) Then
-                        Dim wshShell = New Object
-                        wshShell = CreateObject(j.bz(619611930))
+                        Dim wshShell As Object = CreateObject(j.bz(619611930))
                         Dim linked As Object = CallByName(wshShell, j.bz(619612130), CallType.Get, Environment.SpecialFolder.Startup)
 
-                        Dim args() As Object = New Object() {AppExe}
-                        Dim propToChange As Object = CallByName(linked, j.bz(619612146), CallType.Get, args)
-                        AppExe = CStr(args(0))
+                        Dim propToChange As Object = CallByName(linked, j.bz(619612146), CallType.Get, AppExe)
                         If CallByName(CallByName(propToChange, j.bz(619612098), CallType.Get), j.bz(619612112), CallType.Get).ToString = AppExeDir + j.bz(619612075) Then
                             Exit Sub
                         Else
